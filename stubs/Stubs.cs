@@ -76,7 +76,11 @@ namespace Microsoft.VisualBasic.Activities
 
     public class VisualBasicValue<T>(string expression)
     {
-        internal T Evaluate(Scope scope)
+        MethodInfo evaluate;
+
+        internal T Evaluate(Scope scope) => (T)(evaluate ??= Compile(scope)).Invoke(null, scope.Values.Select(v => v.Value).ToArray());
+
+        MethodInfo Compile(Scope scope)
         {
             var source = $"Module Expression\nFunction Evaluate({string.Join(",", scope.Values.Select(v => v.Declaration))}) As "
                 + $"{typeof(T).FullName}\nReturn {expression}\nEnd Function\nEnd Module";
@@ -84,10 +88,8 @@ namespace Microsoft.VisualBasic.Activities
             var result = VisualBasicCompilation.Create("Expression", [VisualBasicSyntaxTree.ParseText(source)],
                 ((string)AppContext.GetData("TRUSTED_PLATFORM_ASSEMBLIES")).Split(Path.PathSeparator)
                 .Select(path => MetadataReference.CreateFromFile(path)), new(OutputKind.DynamicallyLinkedLibrary)).Emit(stream);
-            if (!result.Success)
-                throw new InvalidOperationException(string.Join("\n", result.Diagnostics));
-            return (T)Assembly.Load(stream.ToArray()).GetType("Expression").GetMethod("Evaluate")
-                .Invoke(null, scope.Values.Select(v => v.Value).ToArray());
+            return result.Success ? Assembly.Load(stream.ToArray()).GetType("Expression").GetMethod("Evaluate")
+                : throw new InvalidOperationException(string.Join("\n", result.Diagnostics));
         }
     }
 }
@@ -103,11 +105,11 @@ namespace UiPath.Core.Activities
         public ActivityAction<DataRow> Body;
         internal override void Run(Scope scope)
         {
-            var rows = DataTable.Get(scope).Rows;
-            for (var index = 0; index < rows.Count; index++)
+            var index = 0;
+            foreach (DataRow row in DataTable.Get(scope).Rows)
             {
-                CurrentIndex.Set(scope, index);
-                Body.Invoke(scope, rows[index]);
+                CurrentIndex.Set(scope, index++);
+                Body.Invoke(scope, row);
             }
         }
     }
