@@ -9,8 +9,8 @@ using UiPath.Excel.Activities;
 
 namespace Forum_ADDindex
 {
-    [System.ComponentModel.Browsable(true)]
-    [System.ComponentModel.Category("Forum_ADDindex")]
+    [Browsable(true)]
+    [Category("Forum_ADDindex")]
     public class Main : Activity
     {
         public Main()
