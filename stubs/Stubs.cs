@@ -133,8 +133,8 @@ namespace UiPath.Excel.Activities
             var rows = workbook.Worksheet(SheetName.Get(scope)).RangeUsed().Rows()
                 .Select(row => row.Cells().Select(cell => cell.GetString()).ToArray()).ToList();
             var table = new DataTable();
-            rows[0].ToList().ForEach(name => table.Columns.Add(AddHeaders ? name : null));
-            rows.Skip(AddHeaders ? 1 : 0).ToList().ForEach(row => table.Rows.Add(row));
+            foreach (var name in rows[0]) table.Columns.Add(AddHeaders ? name : null);
+            foreach (var row in rows.Skip(AddHeaders ? 1 : 0)) table.Rows.Add(row);
             DataTable.Set(scope, table);
         }
     }
