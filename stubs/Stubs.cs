@@ -20,7 +20,7 @@ namespace System.Activities
     public class LocationReference(string name, Type type)
     {
         internal readonly string Name = name, Declaration = $"[{name}] As {type.FullName}";
-        internal object Value = type.IsValueType ? Activator.CreateInstance(type) : null;
+        internal object Value;
     }
 
     public class Variable<T>(string name) : LocationReference(name, typeof(T));
